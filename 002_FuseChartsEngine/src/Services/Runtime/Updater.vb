@@ -1,0 +1,117 @@
+Imports System.Net
+Imports FuseChartsEngine.Services.Internet
+Imports Newtonsoft.Json
+Imports RestSharp
+
+Namespace Services.Runtime
+
+Public Class UpdaterModel
+    Public Property version As String
+    Public Property download As String
+    Public Property IsNew As Boolean
+End Class
+Public Class ProductInfoProvider
+    Implements IProductInfoProvider
+
+    Public ReadOnly Property SimpleProductName As String Implements IProductInfoProvider.SimpleProductName
+        Get
+            Return "FuseCharts"
+        End Get
+    End Property
+    Public ReadOnly Property ProductName As String Implements IProductInfoProvider.ProductName
+        Get
+            Return "FuseCharts™"
+        End Get
+    End Property
+    Public ReadOnly Property SimpleCompanyName As String Implements IProductInfoProvider.SimpleCompanyName
+        Get
+            Return "MelneNia"
+        End Get
+    End Property
+    Public ReadOnly Property ProductLogo As System.Windows.Media.Imaging.BitmapImage Implements IProductInfoProvider.ProductLogo
+        Get
+            Return New System.Windows.Media.Imaging.BitmapImage(New Uri("/FuseChartsUI;component/Resources/Branding/brand.png", UriKind.Relative))
+        End Get
+    End Property
+    Public ReadOnly Property ProductResourceExtension As String Implements IProductInfoProvider.ProductResourceExtension
+        Get
+            Return "fcres"
+        End Get
+    End Property
+    Public ReadOnly Property ProductFileExtension As String Implements IProductInfoProvider.ProductFileExtension
+        Get
+            Return "fch"
+        End Get
+    End Property
+End Class
+
+Public Class AssemblyHelper
+    Implements IAssemblyHelper
+    Public Function GetVersion() As Version Implements IAssemblyHelper.GetVersion
+        Dim assembly As Reflection.Assembly = Reflection.Assembly.GetEntryAssembly()
+        Dim assembyName As Reflection.AssemblyName = assembly.GetName()
+        Dim result As Version = assembyName.Version
+        Return result
+    End Function
+End Class
+Public Class Updater
+    Implements IUpdater
+
+    Private ReadOnly _assemblyHelper As IAssemblyHelper
+    Private ReadOnly _productInfoProvider As IProductInfoProvider
+    Private ReadOnly _endpointResolver As IEndpointResolver
+    Private ReadOnly _restClientFactory As IRestClientFactory
+    Public Sub New(assemblyHelper As IAssemblyHelper, productInfoProvider As IProductInfoProvider, endpointResolver As IEndpointResolver, restClientFactory As IRestClientFactory)
+        _assemblyHelper = assemblyHelper
+        _productInfoProvider = productInfoProvider
+        _endpointResolver = endpointResolver
+        _restClientFactory = restClientFactory
+    End Sub
+
+    Private Function IsVersionNewer(version As String) As Boolean
+        Dim versionArr As String() = _assemblyHelper.GetVersion().ToString.Split(".")
+        Dim vic = 0
+        Dim versionArrC As String() = version.Split(".")
+        For Each v As String In versionArrC
+            If Integer.Parse(versionArr(vic)) < Integer.Parse(v) Then
+                Return True
+            ElseIf Integer.Parse(versionArr(vic)) > Integer.Parse(v) Then
+                Return False
+            End If
+            vic = vic + 1
+        Next
+        Return False
+    End Function
+    Public Function CheckForUpdate() As UpdaterModel Implements IUpdater.CheckForUpdate
+
+        Dim endpoint = _endpointResolver.ResolveHttpEndpoint("current_version_url", Nothing)
+        Dim client = _restClientFactory.GetRestClient(endpoint.ToString())
+        Dim request = New RestRequest()
+        Dim response = client.Get(request)
+        Dim myModel As UpdaterModel = Nothing
+        If response.IsSuccessful Then
+            myModel = JsonConvert.DeserializeObject(Of UpdaterModel)(response.Content)
+            If myModel?.version IsNot Nothing Then
+                If IsVersionNewer(myModel?.version) Then
+                    myModel.IsNew = True
+                End If
+
+                Return myModel
+            Else
+                Throw New Exception($"Did not understand the response from the {_productInfoProvider.SimpleProductName} update server.")
+            End If
+        Else
+            Throw New Exception($"Could not communicate with the {_productInfoProvider.SimpleProductName} update server.")
+        End If
+
+    End Function
+
+    Public Sub PerformUpdate(updateModel As UpdaterModel, parentExePath As String) Implements IUpdater.PerformUpdate
+        Dim client As RestClient = New RestClient(updateModel.download)
+        client.Proxy = New WebProxy()
+        Dim request As RestRequest = New RestRequest()
+        Dim bytes As Byte() = client.DownloadData(request, True)
+        IO.File.WriteAllBytes(parentExePath, bytes)
+    End Sub
+End Class
+End Namespace
