@@ -94,7 +94,7 @@ Public Class FilesystemService
         End Get
     End Property
 
-    Public ReadOnly Property AppName(Optional extension As Boolean = False) As String
+    Public ReadOnly Property AppName(Optional extension As Boolean = False) As String Implements IFilesystemService.AppName
         Get
             ' With extension True this gives "AssemblyName.exe"; otherwise it gives the bare
             ' assembly name.

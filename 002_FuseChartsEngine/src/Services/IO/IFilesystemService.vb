@@ -13,6 +13,7 @@ Public Interface IFilesystemService
     ReadOnly Property DesiredAppPath As String
     ReadOnly Property SessionTemporaryFolder As String
     ReadOnly Property StartMenuPath As String
+    ReadOnly Property AppName(Optional extension As Boolean = False) As String
     ''' <summary>
     ''' These two are the non-roaming counterparts of AppDataPath and CompanyDataPath.
     ''' </summary>

@@ -166,7 +166,7 @@ Public Class WpfPrinter
         metadata.SetQuery("/iTXt/Keyword", "FuseChartsXml".ToCharArray())
         metadata.SetQuery("/iTXt/TextEntry", chartXml)
 
-        Dim bitmapFrame = BitmapFrame.Create(rtb, Nothing, metadata, Nothing)
+        Dim bitmapFrame = System.Windows.Media.Imaging.BitmapFrame.Create(rtb, Nothing, metadata, Nothing)
         pngenc.Frames.Add(bitmapFrame)
 
         Using ms As Stream = File.Create(filepath)

@@ -20,7 +20,7 @@ Public Class ZipperService
             Using gs = New GZipStream(mso, CompressionMode.Compress)
                 gs.Write(b, 0, b.Length)
             End Using
-            retVal = Convert.ToBase64String(mso.ToArray)
+            retVal = System.Convert.ToBase64String(mso.ToArray)
         End Using
         Return retVal
     End Function

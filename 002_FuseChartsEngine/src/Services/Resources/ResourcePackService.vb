@@ -147,7 +147,7 @@ Public Class ResourcePackService
 
         ' remove and re-add any cache hit
         If _memoryCache.Contains(cacheKey, Nothing) Then
-            _memoryCache.Remove(cacheKey, Nothing)
+            _memoryCache.Remove(cacheKey, CType(Nothing, String))
         End If
 
         _memoryCache.Add(cacheKey, resourcePack, (Now + Me._cacheTimeout))

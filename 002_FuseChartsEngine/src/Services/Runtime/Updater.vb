@@ -111,7 +111,7 @@ Public Class Updater
         client.Proxy = New WebProxy()
         Dim request As RestRequest = New RestRequest()
         Dim bytes As Byte() = client.DownloadData(request, True)
-        IO.File.WriteAllBytes(parentExePath, bytes)
+        System.IO.File.WriteAllBytes(parentExePath, bytes)
     End Sub
 End Class
 End Namespace
