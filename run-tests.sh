@@ -8,4 +8,12 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all MONO_ENV_OPTIONS=--interpreter
 
 dotnet build FuseCharts.sln
+
+# The stand-ins the tests reach: APS on PostgreSQL and the HTTP services on port 8765.
+bash stubs/aps/setup.sh
+python3 stubs/services/server.py 8765 &
+server=$!
+trap 'kill $server' EXIT
+for i in $(seq 30); do (echo > /dev/tcp/127.0.0.1/8765) 2>/dev/null && break; sleep 0.5; done
+
 xvfb-run -a dotnet test tests/FuseCharts.Tests/FuseCharts.Tests.vbproj --no-build
