@@ -11,7 +11,8 @@ dotnet build FuseCharts.sln
 
 # The stand-ins the tests reach: APS on PostgreSQL and the HTTP services on port 8765.
 bash stubs/aps/setup.sh
-python3 stubs/services/server.py 8765 &
+export FUSECHARTS_TICKETS="$(mktemp -d)"
+python3 stubs/services/server.py 8765 "$FUSECHARTS_TICKETS" &
 server=$!
 trap 'kill $server' EXIT
 for i in $(seq 30); do (echo > /dev/tcp/127.0.0.1/8765) 2>/dev/null && break; sleep 0.5; done

@@ -13,7 +13,7 @@ Public Class EndpointResolver
     Implements IEndpointResolver
 
 
-    Private Shared ReadOnly ResolverUrl As String = "https://licensing.example/endpoints"
+    Private Shared ReadOnly ResolverUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("EndpointResolverUrl"), "https://licensing.example/endpoints")
 
     Private ReadOnly _appId As String
 
