@@ -17,7 +17,6 @@ Namespace Windows
         Implements IDisplayEditors
 
         Private ReadOnly _productInfoProvider As IProductInfoProvider
-        Private ReadOnly _endpointResolver As IEndpointResolver
         Private ReadOnly _melneniaEndpointResolver As IEndpointResolver
         Private ReadOnly _assemblyHelper As IAssemblyHelper
         Private _controller As FuseChartsController
@@ -25,7 +24,6 @@ Namespace Windows
         Public Sub New(productInfoProvider As IProductInfoProvider, endpointResolver As IEndpointResolver, melneniaEndpointResolver As IEndpointResolver, assemblyHelper As IAssemblyHelper)
             InitializeComponent()
             _productInfoProvider = productInfoProvider
-            _endpointResolver = endpointResolver
             _melneniaEndpointResolver = melneniaEndpointResolver
             _assemblyHelper = assemblyHelper
             Title = productInfoProvider.ProductName
@@ -183,15 +181,6 @@ Namespace Windows
 
         Private Sub LicensingClick(sender As Object, e As RoutedEventArgs)
             _controller.ShowLicensing()
-        End Sub
-
-        Private Sub TutorialClick(sender As Object, e As RoutedEventArgs)
-            Dim tutorial = _endpointResolver.ResolveHttpEndpointNoThrow("tutorial_video")
-            If tutorial Is Nothing Then
-                MessageBox.Show(Me, "The tutorial could not be found.", Title)
-            Else
-                Process.Start(tutorial.ToString())
-            End If
         End Sub
 
         Private Sub SupportTicketClick(sender As Object, e As RoutedEventArgs)
