@@ -467,8 +467,9 @@ Namespace Controllers
         ''' <summary>
         ''' If the pack already has a save location whose file still exists, and no prompt is
         ''' forced, the chart is refreshed and the pack is saved there. Otherwise both editors are
-        ''' shown and the PDF export is run, and its success is returned. When the export fails,
-        ''' savePath is still Nothing, so the call falls through to return False.
+        ''' shown and, once they are, the PDF export is run, and its success is returned. When the
+        ''' export fails or doesn't run, savePath is still Nothing, so the call falls through to
+        ''' return False.
         ''' </summary>
         Public Function SaveToFileDialog(Optional forceLocationPrompt As Boolean = False) As Boolean
             Try
@@ -477,7 +478,7 @@ Namespace Controllers
                     savePath = _fuseChartsPack.SaveLocation
                 Else
                     BothModes()
-                    If ExportToPdf() Then
+                    If _currentMode = CurrentMode.Both AndAlso ExportToPdf() Then
                         Return True
                     End If
                 End If
@@ -640,12 +641,26 @@ Namespace Controllers
 #End Region
 
         ''' <summary>
+        ''' Hands the open pack's chart to the chart editor, so an export only ever writes the open
+        ''' pack. When the pack has nothing to chart, the user is told so and False is returned.
+        ''' </summary>
+        Private Function EditChartForExport() As Boolean
+            Try
+                _chartEditor.Edit(_fuseChartsPack.Chart)
+                Return True
+            Catch ex As FuseChartsUiException
+                MessageBox.Show(ex.Message, ex.Caption, MessageBoxButton.OK, MessageBoxImage.Asterisk)
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Returns the chart editor's result, or False after reporting any exception.
         ''' SaveToFileDialog relies on this value.
         ''' </summary>
         Public Function ExportToPdf() As Boolean
             Try
-                Return _chartEditor.ExportToPdf()
+                Return EditChartForExport() AndAlso _chartEditor.ExportToPdf()
             Catch ex As Exception
                 HandleException(ex)
             End Try
@@ -655,7 +670,7 @@ Namespace Controllers
 
         Public Sub ExportToImage()
             Try
-                _chartEditor.ExportToImage()
+                If EditChartForExport() Then _chartEditor.ExportToImage()
             Catch ex As Exception
                 HandleException(ex)
             End Try
@@ -704,7 +719,7 @@ Namespace Controllers
 
         Public Sub ExportToClipboard()
             Try
-                _chartEditor.ExportToClipboard()
+                If EditChartForExport() Then _chartEditor.ExportToClipboard()
             Catch ex As Exception
                 HandleException(ex)
             End Try
@@ -716,6 +731,8 @@ Namespace Controllers
                 Dim resourcePackList As Models.Resources.ResourcesPackList = _resourcePackListService.GetResourcesPackList()
                 Dim resourcePackEditor As IResourcePackListEditor = _resourcePackListWindowFactory()
                 resourcePackEditor.EditList(resourcePackList)
+                ' Redraws the chart with the default pack the list now names.
+                _chartEditor.UpdateChart(False)
             Catch ex As Exception
                 HandleException(ex)
             End Try

@@ -127,7 +127,9 @@ Namespace Controls
 
         ''' <summary>
         ''' Nodes keep their persisted place and size. The others are laid out in rows: an owned
-        ''' entity one row below its lowest owner, annotations in the row below all entities.
+        ''' entity one row below its lowest owner, annotations in the row below all entities. A full
+        ''' row goes on in a new row below and moves the rows under it down; when the rows don't fit
+        ''' on the page, nodes and gaps are drawn smaller until they do.
         ''' </summary>
         Private Function LayOut(nodes As List(Of ChartNode)) As Dictionary(Of String, Rect)
             Dim level = nodes.ToDictionary(Function(node) node.ReferenceId, Function(node) 0)
@@ -139,18 +141,35 @@ Namespace Controls
                 Next
             Next
             Dim annotationRow = If(level.Any(), level.Values.Max() + 1, 0)
+            Dim rowOf = nodes.ToDictionary(Function(node) node.ReferenceId, Function(node) If(TypeOf node Is ChartAnnotationNode, annotationRow, level(node.ReferenceId)))
+            Dim rowSizes = rowOf.Values.GroupBy(Function(row) row).ToDictionary(Function(group) group.Key, Function(group) group.Count())
+
+            Dim scale = 1.0
+            Dim columns As Integer
+            Do
+                columns = Math.Max(1, CInt(Math.Floor((Page.Width - 2 * PageMargin + ColumnGap * scale) / ((NodeWidth + ColumnGap) * scale))))
+                Dim lines = rowSizes.Values.Sum(Function(count) (count + columns - 1) \ columns)
+                If TopMargin + ((lines - 1) * RowHeight + NodeHeight) * scale <= Page.Height - PageMargin Then Exit Do
+                scale *= 0.9
+            Loop
+            Dim firstLine As New Dictionary(Of Integer, Integer)
+            Dim nextLine = 0
+            For Each row In rowSizes.Keys.OrderBy(Function(key) key)
+                firstLine(row) = nextLine
+                nextLine += (rowSizes(row) + columns - 1) \ columns
+            Next
 
             Dim bounds As New Dictionary(Of String, Rect)
             Dim rowCounts As New Dictionary(Of Integer, Integer)
             For Each node In nodes
-                Dim row = If(TypeOf node Is ChartAnnotationNode, annotationRow, level(node.ReferenceId))
-                Dim column = If(rowCounts.ContainsKey(row), rowCounts(row), 0)
-                rowCounts(row) = column + 1
+                Dim row = rowOf(node.ReferenceId)
+                Dim slot = If(rowCounts.ContainsKey(row), rowCounts(row), 0)
+                rowCounts(row) = slot + 1
                 bounds(node.ReferenceId) = New Rect(
-                    If(node.PersistedX, PageMargin + column * (NodeWidth + ColumnGap)),
-                    If(node.PersistedY, TopMargin + row * RowHeight),
-                    If(node.PersistedWidth, NodeWidth),
-                    If(node.PersistedHeight, NodeHeight))
+                    If(node.PersistedX, PageMargin + (slot Mod columns) * (NodeWidth + ColumnGap) * scale),
+                    If(node.PersistedY, TopMargin + (firstLine(row) + slot \ columns) * RowHeight * scale),
+                    If(node.PersistedWidth, NodeWidth * scale),
+                    If(node.PersistedHeight, NodeHeight * scale))
             Next
             Return bounds
         End Function
@@ -405,16 +424,25 @@ Namespace Controls
             Redraw()
         End Sub
 
+        ''' <summary>
+        ''' The page laid out at its own size, so an export has what Draw put on it, on screen or not.
+        ''' </summary>
+        Private Function LaidOutPage() As Canvas
+            Page.Measure(New Size(Page.Width, Page.Height))
+            Page.Arrange(New Rect(0, 0, Page.Width, Page.Height))
+            Return Page
+        End Function
+
         Public Function ExportToPdf() As Boolean Implements IChartEditor.ExportToPdf
-            Return _printer.ExportToPdf(Page, _chart)
+            Return _printer.ExportToPdf(LaidOutPage(), _chart)
         End Function
 
         Public Sub ExportToImage() Implements IChartEditor.ExportToImage
-            _printer.ExportToPng(Page, _chart)
+            _printer.ExportToPng(LaidOutPage(), _chart)
         End Sub
 
         Public Sub ExportToClipboard() Implements IChartEditor.ExportToClipboard
-            _printer.ExportToClipboard(Page, _chart)
+            _printer.ExportToClipboard(LaidOutPage(), _chart)
         End Sub
     End Class
 End Namespace

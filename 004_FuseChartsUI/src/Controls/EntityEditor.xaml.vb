@@ -113,9 +113,18 @@ Namespace Controls
             EditDetails(entity)
         End Sub
 
+        ''' <summary>
+        ''' Selects the annotation's row and asks for its new text, which the chart then shows.
+        ''' </summary>
         Public Sub EditAnnotation(annotationID As String) Implements IEntityEditor.EditAnnotation
             Dim annotation = _pack.AnnotationList?.GetAnnotationById(annotationID)
-            If annotation IsNot Nothing Then SelectRow(AnnotationGrid, annotation)
+            If annotation Is Nothing Then Return
+            SelectRow(AnnotationGrid, annotation)
+            Dim content = Microsoft.VisualBasic.Interaction.InputBox("Text of the annotation:", "Edit annotation", annotation.Content)
+            If String.IsNullOrWhiteSpace(content) Then Return
+            annotation.Content = content
+            AnnotationGrid.Items.Refresh()
+            _annotationService.UpdateAnnotation(annotation)
         End Sub
 
         ''' <summary>
@@ -189,7 +198,9 @@ Namespace Controls
             Dim entity = TryCast(choice.DataContext, Entity)
             If entity Is Nothing OrElse choice.SelectedItem Is Nothing Then Return
             Dim type = DirectCast(choice.SelectedItem, EntityType)
-            If type <> entity.EntityType Then _entityService.ChangeEntityType(entity, type)
+            If type = entity.EntityType Then Return
+            _entityService.ChangeEntityType(entity, type)
+            _entityService.UpdateEntity(entity)
         End Sub
 
         Private Sub ShowOnChartClick(sender As Object, e As RoutedEventArgs)
