@@ -50,11 +50,11 @@ Namespace Windows
         End Sub
 
         Private Sub TestClick(sender As Object, e As RoutedEventArgs)
-            DataSourceTest.Run(Me, _getDataSource, ReadConfig())
+            DataSourceTest.Run(Me, _getDataSource, ReadConfig(), True)
         End Sub
 
         Private Sub OkClick(sender As Object, e As RoutedEventArgs)
-            DialogResult = True
+            If DataSourceTest.NameGiven(Me, NameBox.Text) Then DialogResult = True
         End Sub
     End Class
 End Namespace

@@ -17,13 +17,16 @@ Namespace Windows
         Implements IDisplayEditors
 
         Private ReadOnly _productInfoProvider As IProductInfoProvider
+        Private ReadOnly _endpointResolver As IEndpointResolver
         Private ReadOnly _melneniaEndpointResolver As IEndpointResolver
         Private ReadOnly _assemblyHelper As IAssemblyHelper
         Private _controller As FuseChartsController
+        Private _quitting As Boolean
 
         Public Sub New(productInfoProvider As IProductInfoProvider, endpointResolver As IEndpointResolver, melneniaEndpointResolver As IEndpointResolver, assemblyHelper As IAssemblyHelper)
             InitializeComponent()
             _productInfoProvider = productInfoProvider
+            _endpointResolver = endpointResolver
             _melneniaEndpointResolver = melneniaEndpointResolver
             _assemblyHelper = assemblyHelper
             Title = productInfoProvider.ProductName
@@ -39,12 +42,18 @@ Namespace Windows
                                                     Title = _productInfoProvider.ProductName
                                                     EditorHost.Children.Clear()
                                                 End Sub
-            AddHandler controller.Quitting, Sub() Close()
+            AddHandler controller.Quitting, Sub()
+                                                _quitting = True
+                                                Close()
+                                            End Sub
         End Sub
 
 #Region "IDisplayEditors"
+        ''' <summary>
+        ''' Quit chosen before the window was ever shown has already closed it, so it isn't shown.
+        ''' </summary>
         Private Sub ShowMain() Implements IDisplayEditors.ShowDialog
-            ShowDialog()
+            If Not _quitting Then ShowDialog()
         End Sub
 
         Public Sub Display(entityEditor As IEntityEditor) Implements IDisplayEditors.Display
@@ -181,6 +190,15 @@ Namespace Windows
 
         Private Sub LicensingClick(sender As Object, e As RoutedEventArgs)
             _controller.ShowLicensing()
+        End Sub
+
+        Private Sub TutorialClick(sender As Object, e As RoutedEventArgs)
+            Dim tutorial = _endpointResolver.ResolveHttpEndpointNoThrow("tutorial_video")
+            If tutorial Is Nothing Then
+                MessageBox.Show(Me, "The tutorial could not be found.", Title)
+            Else
+                Process.Start(tutorial.ToString())
+            End If
         End Sub
 
         Private Sub SupportTicketClick(sender As Object, e As RoutedEventArgs)

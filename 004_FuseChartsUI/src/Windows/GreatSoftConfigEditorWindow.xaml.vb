@@ -46,7 +46,7 @@ Namespace Windows
         End Sub
 
         Private Sub OkClick(sender As Object, e As RoutedEventArgs)
-            DialogResult = True
+            If DataSourceTest.NameGiven(Me, NameBox.Text) Then DialogResult = True
         End Sub
     End Class
 End Namespace

@@ -30,6 +30,7 @@ Namespace Windows
         Private Sub ShowStatus(status As FuseChartsLicenseStatusModel)
             _status = status
             StatusText.Text = _licenseService.GetStatusDescription(status.LicenseStatus)
+            ExpiryText.Text = If(status.Expiry.HasValue, $"Expires {status.Expiry.Value:d}", "")
             ContinueButton.IsEnabled = status.CanProceed
         End Sub
 
