@@ -51,9 +51,9 @@ namespace WelsaNor
             var queryResult = LookupClients(filters, columnMappings);
             Dictionary<string, Dictionary<string, string>> groupedResult = new Dictionary<string, Dictionary<string, string>>();
 
-            // The lookup key is the value mapped to GroupCode, or GroupCode itself when that key
-            // is absent.
-            string clientCodeKey = columnMappings.ContainsKey("GroupCode") ? columnMappings["GroupCode"] : "GroupCode";
+            // Execute has renamed the rows to the mapping keys, so the group code is read under
+            // GroupCode whatever source column it came from.
+            string clientCodeKey = "GroupCode";
             foreach (Dictionary<string, string> row in queryResult)
             {
                 if (row.ContainsKey(clientCodeKey))

@@ -52,6 +52,10 @@ Public Class PracticeSystemTests
         Assert.Equal(New Date?(New Date(1970, 5, 6)), entities(0).GetProperty(Of DateProperty)(ExtraProperty.PropertyType.Birthday).DateTime)
         Assert.Null(entities(1).GetProperty(Of DateProperty)(ExtraProperty.PropertyType.Birthday).DateTime)
         Assert.Equal(New Date?(New Date(2001, 7, 1)), entities(2).GetProperty(Of DateProperty)(ExtraProperty.PropertyType.TrustStart).DateTime)
+
+        Dim connector As New WelsaNor.WelsaNor(New WelsaNor.RestClientFactory, New WelsaNor.GreatsoftConfig With {.BaseUri = ServerUrl, .ClientId = "fusecharts", .ClientSecret = "greatsoft-secret"})
+        Dim renamed = connector.LookupGroups(Nothing, New Dictionary(Of String, String) From {{"GroupCode", "GroupDescription"}})
+        Assert.Equal({"Smith Family Group", "Jones Group"}, renamed.Select(Function(row) row("GroupCode")))
     End Sub
 
     <Fact>
