@@ -30,11 +30,11 @@ Module VisualObjectDependencyHelper
                 Return parentContentElement
             End If
 
-            Dim fce As FrameworkContentElement = DirectCast(contentElement, FrameworkContentElement)
+            Dim fce As FrameworkContentElement = TryCast(contentElement, FrameworkContentElement)
             Return If(fce IsNot Nothing, fce.Parent, Nothing)
         End If
 
-        Dim fe = DirectCast(child, FrameworkElement)
+        Dim fe = TryCast(child, FrameworkElement)
 
         If fe IsNot Nothing Then
             ' Use the logical parent first
@@ -73,16 +73,16 @@ Module VisualObjectDependencyHelper
     End Function
 
     ''' <summary>
-    ''' The point must be in the coordinates of reference. The result comes from TryFindParent, so a
-    ''' hit on a cell's TextBlock climbs up to its DataGridRow, and a hit outside the grid's rows
-    ''' returns Nothing.
+    ''' The point must be in the coordinates of reference. A hit element that is a T is returned
+    ''' itself; otherwise the result comes from TryFindParent, so a hit on a cell's TextBlock climbs
+    ''' up to its DataGridRow, and a hit outside the grid's rows returns Nothing.
     ''' </summary>
     Public Function TryFindFromPoint(Of T As DependencyObject)(reference As UIElement, point As Point) As T
         Dim element As DependencyObject = DirectCast(reference.InputHitTest(point), DependencyObject)
 
         If element Is Nothing Then
             Return Nothing
-        ElseIf element Is GetType(T) Then
+        ElseIf TypeOf element Is T Then
             Return DirectCast(element, T)
         End If
         Return TryFindParent(Of T)(element)

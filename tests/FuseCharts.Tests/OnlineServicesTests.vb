@@ -76,6 +76,10 @@ Public Class OnlineServicesTests
         Assert.Contains("jo@example.com", ticket)
         Assert.Contains("screenshot.png", ticket)
         Assert.Contains("FuseDocsException.log", ticket)
+
+        Dim bare = $"No attachments {Guid.NewGuid()}"
+        Assert.True(lodger.LodgeTicket(bare, "Nothing happens.", "Jo Bloggs", "jo@example.com", 2, Nothing))
+        Assert.Single(KeptTickets().Where(Function(text) text.Contains(bare)))
     End Sub
 
     <Fact>

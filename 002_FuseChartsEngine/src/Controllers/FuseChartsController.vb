@@ -234,7 +234,8 @@ Namespace Controllers
                 End If
             Catch ex As Exception
                 ' The error is logged and reported through ExceptionThrown, then rethrown so the
-                ' caller also sees a failed start-up.
+                ' caller also sees a failed start-up. The splash is closed first, if still open.
+                splash.Close()
                 HandleException(ex)
                 Throw
             End Try
@@ -342,8 +343,8 @@ Namespace Controllers
                 End If
                 ' The pack is cleared only once the user has agreed to lose or save its changes.
                 If countinueClosing AndAlso _fuseChartsPack IsNot Nothing Then
-                    _fuseChartsPack = Nothing
                     RaiseEvent PackUnloaded(_fuseChartsPack)
+                    _fuseChartsPack = Nothing
                 End If
                 If countinueClosing Then
                     _currentMode = CurrentMode.Closed

@@ -19,8 +19,11 @@ Namespace Windows
             Show()
         End Sub
 
+        ''' <summary>
+        ''' A window that is already closed can't be closed again, so only an open splash is closed.
+        ''' </summary>
         Private Sub CloseSplash() Implements ISplashWindow.Close
-            Close()
+            If IsVisible Then Close()
         End Sub
     End Class
 End Namespace

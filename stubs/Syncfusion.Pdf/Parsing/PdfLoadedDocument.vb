@@ -5,6 +5,8 @@ Imports PdfSharp.Pdf.IO
 
 Namespace Parsing
     Public Class PdfLoadedDocument
+        Implements IDisposable
+
         Public ReadOnly Property DocumentInformation As New PdfDocumentInformation
 
         Public Sub New(path As String)
@@ -16,6 +18,10 @@ Namespace Parsing
                     End If
                 Next
             End Using
+        End Sub
+
+        ' The file is already closed once its entries are read.
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 End Namespace

@@ -260,6 +260,7 @@ Namespace Models.Entities
     ''' <summary>
     ''' An <see cref="ExtraProperty"/> represnting just text.
     ''' </summary>
+    <DataContract()>
     Public Class TextProperty
         Inherits ExtraProperty
 
@@ -287,6 +288,7 @@ Namespace Models.Entities
         ''' Gets or sets the content of this property.
         ''' </summary>
         ''' <returns></returns>
+        <DataMember>
         Public Property Text As String
             Set(ByVal value As String)
                 _text = value

@@ -112,36 +112,37 @@ Public Class FuseChartsSerializer
                     xml = fs.ReadToEnd()
                 End Using
             ElseIf extension = ".pdf" Then
-                Dim doc = New PdfLoadedDocument(path)
-                If doc.DocumentInformation.CustomMetadata.ContainsKey("FuseChartsXml") Then
-                    Dim compressedString = doc.DocumentInformation.CustomMetadata.Item("FuseChartsXml")
+                Using doc = New PdfLoadedDocument(path)
+                    If doc.DocumentInformation.CustomMetadata.ContainsKey("FuseChartsXml") Then
+                        Dim compressedString = doc.DocumentInformation.CustomMetadata.Item("FuseChartsXml")
 
-                    ' The metadata string is written as UTF-16 and read back again. The reader
-                    ' detects the byte-order mark, so Decompress receives the same text.
-                    Using ms As MemoryStream = New MemoryStream()
-                        Using myWriter As New StreamWriter(ms, System.Text.Encoding.Unicode, 1024, True)
-                            myWriter.Write(compressedString)
-                            myWriter.Flush()
-                            ms.Position = 0
+                        ' The metadata string is written as UTF-16 and read back again. The reader
+                        ' detects the byte-order mark, so Decompress receives the same text.
+                        Using ms As MemoryStream = New MemoryStream()
+                            Using myWriter As New StreamWriter(ms, System.Text.Encoding.Unicode, 1024, True)
+                                myWriter.Write(compressedString)
+                                myWriter.Flush()
+                                ms.Position = 0
+                            End Using
+                            Using myWriter As New StreamReader(ms)
+                                xml = _zipper.Decompress(myWriter.ReadToEnd())
+                                ' Only the PDF route passes its XML through UpgradeXML.
+                                xml = UpgradeXML(xml)
+                            End Using
                         End Using
-                        Using myWriter As New StreamReader(ms)
-                            xml = _zipper.Decompress(myWriter.ReadToEnd())
-                            ' Only the PDF route passes its XML through UpgradeXML.
-                            xml = UpgradeXML(xml)
-                        End Using
-                    End Using
-                Else
-                    MessageBox.Show($"This PDF does not appear to be a valid {_productInfoProvider.SimpleProductName} PDF.")
-                End If
+                    Else
+                        MessageBox.Show($"This PDF does not appear to be a valid {_productInfoProvider.SimpleProductName} PDF.")
+                    End If
+                End Using
             ElseIf extension = ".png" Then
-                Using stream As FileStream = New FileStream(path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+                Using stream As FileStream = New FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)
                     Dim decoder = New PngBitmapDecoder(stream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
-                    Dim md = decoder.Frames(0).CreateInPlaceBitmapMetadataWriter
+                    Dim md = DirectCast(decoder.Frames(0).Metadata, BitmapMetadata)
                     ' i starts at 0, and each iTXt chunk is checked in index order until one has
                     ' the keyword FuseChartsXml.
                     Dim i As Integer
                     If Not md.GetQuery("/[" + i.ToString + "]iTXt/Keyword") Is Nothing Then
-                        While Not md.GetQuery("/[" + i.ToString + "]iTXt/Keyword").ToString Is Nothing
+                        While Not md.GetQuery("/[" + i.ToString + "]iTXt/Keyword") Is Nothing
                             Dim keyword = md.GetQuery("/[" + i.ToString + "]iTXt/Keyword").ToString
                             Dim textEntry = md.GetQuery("/[" + i.ToString + "]iTXt/TextEntry").ToString
                             If keyword.Equals("FuseChartsXml") Then
@@ -150,6 +151,7 @@ Public Class FuseChartsSerializer
                             End If
                             i += 1
                         End While
+                        If xml Is Nothing Then MessageBox.Show($"This image does not appear to be a valid {_productInfoProvider.SimpleProductName} PNG.")
                     Else
                         MessageBox.Show($"This image does not appear to be a valid {_productInfoProvider.SimpleProductName} PNG.")
                     End If

@@ -46,7 +46,7 @@ Public Class WpfPrinter
 
         If Not String.IsNullOrWhiteSpace(filepath) Then
 
-            Dim pngpath = Path.GetTempFileName() & ".png"
+            Dim pngpath = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".png")
 
             ExportToPng(wpfControl, chart, pngpath, False)
 
@@ -91,6 +91,7 @@ Public Class WpfPrinter
 
                 End Using
             End Using
+            File.Delete(pngpath)
 
         End If
 
@@ -192,7 +193,7 @@ Public Class WpfPrinter
     ''' <param name="wpfControl">The WPF control.</param>
     ''' <param name="chart">The chart.</param>
     Public Sub ExportToClipboard(wpfControl As Visual, chart As Models.Visualisation.Chart) Implements IWpfPrinter.ExportToClipboard
-        Dim tempPath As String = Path.GetTempFileName() & ".png"
+        Dim tempPath As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".png")
 
         Me.ExportToPng(wpfControl, chart, filepath:=tempPath, launch:=False)
 

@@ -181,8 +181,9 @@ Public Class ResourcePackService
         If resource.Type = FileResource.FileType.Jpg Then
             Dim pngPath = $"{_filesystemService.SessionTemporaryFolder}\{resource.Md5}.png"
             If Not File.Exists(pngPath) Then
-                Dim jpg = Drawing.Image.FromFile(rawPath)
-                jpg.Save(pngPath, Drawing.Imaging.ImageFormat.Png)
+                Using jpg = Drawing.Image.FromFile(rawPath)
+                    jpg.Save(pngPath, Drawing.Imaging.ImageFormat.Png)
+                End Using
             End If
             rawPath = pngPath
         End If

@@ -54,9 +54,9 @@ Namespace Services.Ticketing
         Public Function LodgeTicket(title As String, details As String, name As String, email As String, priority As Integer, files As List(Of String)) As Boolean
 
             ' The log is added to the caller's own list, so it counts toward the size limit and
-            ' that list stays changed after the call.
+            ' that list stays changed after the call. With no list, no file is attached.
             Dim log = LogPath()
-            files.Add(log)
+            files?.Add(log)
 
             ' Sets the protocol for the whole process, so every later ServicePointManager-based
             ' connection uses it, not only this request.

@@ -63,9 +63,10 @@ Namespace Services.Visualisation
                     Dim foundEntity As ChartEntityNode = TryCast(node, ChartEntityNode)
                     If foundEntity IsNot Nothing Then
                         foundEntity.Name = entity.Name
-                        ' Visibility here follows ShowOnChart alone; AddNode additionally hides
-                        ' trustee companies and corporate agents.
-                        foundEntity.ShowOnMainChart = entity.ShowOnChart
+                        ' As in AddNode, ShowOnChart and the entity type decide visibility, so
+                        ' trustee companies and corporate agents stay hidden.
+                        foundEntity.ShowOnMainChart = entity.ShowOnChart And Not (entity.EntityType = EntityType.TrusteeCompany _
+                                                                                 Or entity.EntityType = EntityType.CorporateAgent)
                         foundEntity.EntityDetails = GetDetailsForDisplay(entity)
                         ' Draw properties are recomputed from the entity type, while the
                         ' Persisted* layout and styling stay untouched; ownership lines and
@@ -81,11 +82,18 @@ Namespace Services.Visualisation
                     End If
                 Case IEntityService.ChangeType.Delete
                     Dim node As ChartNode = GetNodeById(chart, entity.Id)
-                    ' When no node matches, node is Nothing, and both the Remove call and the
-                    ' Delete event still run with it; lines and containers that refer to the
-                    ' entity stay on the chart.
-                    chart.ChartNodes.Remove(node)
-                    RaiseEvent NodeChanged(node, IChartService.NodeChangeType.Delete)
+                    ' When no node matches, nothing is removed and no event is raised; otherwise
+                    ' the lines and the container that refer to the entity go with its node.
+                    If node IsNot Nothing Then
+                        chart.ChartNodes.Remove(node)
+                        For Each line In chart.ChartLines.Where(Function(l) l.PersistedBeginID = entity.Id Or l.PersistedEndID = entity.Id).ToList()
+                            chart.ChartLines.Remove(line)
+                        Next
+                        For Each cont In chart.ChartContainers.Where(Function(c) c.Child.EntityId = entity.Id).ToList()
+                            chart.ChartContainers.Remove(cont)
+                        Next
+                        RaiseEvent NodeChanged(node, IChartService.NodeChangeType.Delete)
+                    End If
             End Select
         End Sub
 
