@@ -56,6 +56,14 @@ Public Class OnlineServicesTests
         updater.PerformUpdate(update, exe)
 
         Assert.Equal(New WebClient().DownloadData(update.download), File.ReadAllBytes(exe))
+
+        ' A missing download, or one on another server, leaves the program as it was.
+        File.WriteAllText(exe, "the old program")
+        update.download = $"{ServerUrl}/download/FuseCharts-9.9.9.exe"
+        Assert.Throws(Of Exception)(Sub() updater.PerformUpdate(update, exe))
+        update.download = "http://localhost:8765/download/FuseCharts-2.5.0.exe"
+        Assert.Throws(Of Exception)(Sub() updater.PerformUpdate(update, exe))
+        Assert.Equal("the old program", File.ReadAllText(exe))
     End Sub
 
     Private Shared Function KeptTickets() As String()

@@ -197,7 +197,11 @@ Public Class WpfPrinter
 
         Me.ExportToPng(wpfControl, chart, filepath:=tempPath, launch:=False)
 
-        Dim b = New BitmapImage(New Uri(tempPath))
+        Dim b As BitmapSource
+        Using stream = File.OpenRead(tempPath)
+            b = BitmapFrame.Create(stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
+        End Using
+        File.Delete(tempPath)
 
         Clipboard.SetImage(b)
     End Sub

@@ -107,11 +107,18 @@ Public Class Updater
     End Function
 
     Public Sub PerformUpdate(updateModel As UpdaterModel, parentExePath As String) Implements IUpdater.PerformUpdate
+        Dim endpoint = _endpointResolver.ResolveHttpEndpoint("current_version_url", Nothing)
+        If Uri.Compare(endpoint, New Uri(updateModel.download), UriComponents.SchemeAndServer, UriFormat.Unescaped, StringComparison.OrdinalIgnoreCase) <> 0 Then
+            Throw New Exception($"The download is not on the {_productInfoProvider.SimpleProductName} update server.")
+        End If
         Dim client As RestClient = New RestClient(updateModel.download)
         client.Proxy = New WebProxy()
         Dim request As RestRequest = New RestRequest()
-        Dim bytes As Byte() = client.DownloadData(request, True)
-        System.IO.File.WriteAllBytes(parentExePath, bytes)
+        Dim response = client.Execute(request)
+        If Not response.IsSuccessful Then
+            Throw New Exception($"Could not download the update from the {_productInfoProvider.SimpleProductName} update server.")
+        End If
+        System.IO.File.WriteAllBytes(parentExePath, response.RawBytes)
     End Sub
 End Class
 End Namespace
