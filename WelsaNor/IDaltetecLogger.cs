@@ -5,6 +5,6 @@ using System.Diagnostics;
 
 namespace WelsaNor {
     public interface IDaltetecLogger {
-        void DebugLog(EventLogEntryType information, string v);
+        void DebugLog(EventLogEntryType entryType, string message);
     }
 }

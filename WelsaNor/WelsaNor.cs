@@ -38,7 +38,7 @@ namespace WelsaNor
             // unrenamed rows.
             if (columnMappings?.Any() == true)
             {
-                columnMappings = columnMappings?.Where(kvp => kvp.Key.StartsWith("Group")).ToDictionary(p => p.Key, p => p.Value);
+                columnMappings = columnMappings.Where(kvp => kvp.Key.StartsWith("Group")).ToDictionary(p => p.Key, p => p.Value);
             }
             else
             {
@@ -66,14 +66,12 @@ namespace WelsaNor
                 }
             }
 
-            var groups = groupedResult.Select(x => x.Value).ToList();
-            return groups;
+            return groupedResult.Select(x => x.Value).ToList();
         }
         public List<Dictionary<string, string>> LookupClients(IDictionary<string, string> filters, IDictionary<string, string> columnMappings)
         {
             var odataFilters = GetODataFilters(filters);
-            var result = Execute("/Rest/Api/CRMLookup/ClientGenInfo", odataFilters, columnMappings);
-            return result;
+            return Execute("/Rest/Api/CRMLookup/ClientGenInfo", odataFilters, columnMappings);
         }
 
         private IList<ODataFilter> GetODataFilters(IDictionary<string, string> filters)
@@ -93,8 +91,7 @@ namespace WelsaNor
 
         private string GetToken()
         {
-            var resp = RequestToken();
-            return resp.access_token;
+            return RequestToken().access_token;
         }
 
         /// <summary>
@@ -113,8 +110,7 @@ namespace WelsaNor
             var resp = client.Post(request);
             if (resp.IsSuccessful == true)
             {
-                var basic = JsonConvert.DeserializeObject<GreatsoftToken>(resp.Content);
-                return basic;
+                return JsonConvert.DeserializeObject<GreatsoftToken>(resp.Content);
             }
             throw new Exception("Could not successfully authenticate with Greatsoft: " + resp.ErrorMessage, resp.ErrorException);
         }
@@ -181,7 +177,7 @@ namespace WelsaNor
             {
                 // rename the columns
 
-                var output = totalResult.Select(resultDictionary =>
+                return totalResult.Select(resultDictionary =>
                 {
                     var outputDictionary = new Dictionary<string, string>();
 
@@ -194,8 +190,6 @@ namespace WelsaNor
                     }
                     return outputDictionary;
                 }).ToList();
-
-                return output;
             }
 
             // Without mappings, rows keep the service's own column names.
