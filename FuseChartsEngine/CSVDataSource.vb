@@ -109,14 +109,14 @@ Public Class CSVDataSource
     ''' anyway.
     ''' </summary>
     Public Function GetGroups() As IList(Of Group) Implements IDataSource.GetGroups
-        Dim ll As New LinkedList(Of Group)
+        Dim groups As New LinkedList(Of Group)
 
         Dim entityGroup As New Group
         entityGroup.Name = "CSV GROUP"
         entityGroup.Id = "CSV"
 
-        ll.AddLast(entityGroup)
-        Return ll.ToList()
+        groups.AddLast(entityGroup)
+        Return groups.ToList()
     End Function
 
     Private Sub ParseFirstRow(headings As String())

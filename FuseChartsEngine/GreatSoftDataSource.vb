@@ -67,15 +67,15 @@ Public Class GreatSoftDataSource
                 End If
             Next
 
-            Dim newEnity = _entityService.AddEntity(clientEntityType, entityList)
+            Dim newEntity = _entityService.AddEntity(clientEntityType, entityList)
             ' The display name comes from the ClientNameInitialsNS column.
-            newEnity.Name = row("ClientNameInitialsNS")
+            newEntity.Name = row("ClientNameInitialsNS")
             Select Case (clientEntityType)
                 Case EntityType.Individual
                     ' CDate parses with the current culture. Text it cannot read raises
                     ' InvalidCastException, which is not caught here and ends the whole call.
                     If Not String.IsNullOrEmpty(row("ClientBirthDate")) Then
-                        newEnity.GetProperty(Of DateProperty)(ExtraProperty.PropertyType.Birthday).DateTime = CDate(row("ClientBirthDate"))
+                        newEntity.GetProperty(Of DateProperty)(ExtraProperty.PropertyType.Birthday).DateTime = CDate(row("ClientBirthDate"))
                     End If
                 Case EntityType.Partnership
                     If Not String.IsNullOrEmpty(row("ClientPartnerName")) Then
@@ -84,7 +84,7 @@ Public Class GreatSoftDataSource
                     If Not String.IsNullOrEmpty(row("ClientDateOpen")) Then
                         ' A trust's start date is taken from the client's ClientDateOpen
                         ' column.
-                        newEnity.GetProperty(Of DateProperty)(ExtraProperty.PropertyType.TrustStart).DateTime = CDate(row("ClientDateOpen"))
+                        newEntity.GetProperty(Of DateProperty)(ExtraProperty.PropertyType.TrustStart).DateTime = CDate(row("ClientDateOpen"))
                     End If
             End Select
 
@@ -98,16 +98,16 @@ Public Class GreatSoftDataSource
     ''' the connector returns them.
     ''' </summary>
     Public Function GetGroups() As IList(Of Group) Implements IDataSource.GetGroups
-        Dim ll As New LinkedList(Of Group)
+        Dim groups As New LinkedList(Of Group)
         Dim rows = _connector.LookupGroups(Nothing, Nothing)
         For Each row In rows
             Dim group As New Group
             group.Id = row("GroupCode")
             group.Name = row("GroupDescription")
-            ll.AddLast(group)
+            groups.AddLast(group)
 
         Next
-        Return ll.ToList()
+        Return groups.ToList()
     End Function
 
 #End Region

@@ -58,8 +58,8 @@ Public Class ResortableGridAssister
             Return
         End If
         If e.OriginalSource.GetType Is GetType(TextBlock) Then
-            Dim tmp As TextBlock = e.OriginalSource
-            If (tmp.Text = "☰") Then
+            Dim textBlock As TextBlock = e.OriginalSource
+            If (textBlock.Text = "☰") Then
                 Try
                     ' Get the current row 
                     Dim row = VisualObjectDependencyHelper.TryFindFromPoint(Of DataGridRow)(sender, e.GetPosition(_parent.Grid))
@@ -70,11 +70,11 @@ Public Class ResortableGridAssister
                     ' We have a populated item 
 
                     _isDragging = True
-                    Dim gg = DirectCast(sender, DataGrid)
+                    Dim grid = DirectCast(sender, DataGrid)
                     _itemsSelected.Clear()
                     ' The grid's current selection is dragged as a group. If nothing is selected,
                     ' only the row under the pointer is dragged.
-                    _itemsSelected.AddRange(gg.SelectedItems.Cast(Of Object))
+                    _itemsSelected.AddRange(grid.SelectedItems.Cast(Of Object))
                     If (_itemsSelected.Count = 0) Then
                         _itemsSelected.Add(row.DataContext)
                     End If

@@ -332,21 +332,21 @@ Namespace Controllers
             ' Decides whether the close goes ahead. Yes saves through SaveToFileDialog, and the
             ' close continues only if that save reports success. No discards the changes. Cancel,
             ' or closing the message box, aborts the close.
-            Dim countinueClosing As Boolean = True
+            Dim continueClosing As Boolean = True
             Try
                 If _fuseChartsPack IsNot Nothing AndAlso _fileSaver.HasChanged(_fuseChartsPack) Then
                     Select Case MessageBox.Show(String.Format("The open {0} pack has unsaved changes - would you like to save them?", _productInfoProvider.SimpleProductName), "Unsaved changes", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
-                        Case MessageBoxResult.Yes : countinueClosing = SaveToFileDialog()
+                        Case MessageBoxResult.Yes : continueClosing = SaveToFileDialog()
                         Case MessageBoxResult.No
-                        Case Else : countinueClosing = False
+                        Case Else : continueClosing = False
                     End Select
                 End If
                 ' The pack is cleared only once the user has agreed to lose or save its changes.
-                If countinueClosing AndAlso _fuseChartsPack IsNot Nothing Then
+                If continueClosing AndAlso _fuseChartsPack IsNot Nothing Then
                     RaiseEvent PackUnloaded(_fuseChartsPack)
                     _fuseChartsPack = Nothing
                 End If
-                If countinueClosing Then
+                If continueClosing Then
                     _currentMode = CurrentMode.Closed
                 End If
             Catch ex As Exception
@@ -355,7 +355,7 @@ Namespace Controllers
                 ' need a closed pack then do nothing.
                 Return False
             End Try
-            Return countinueClosing
+            Return continueClosing
         End Function
 
         ''' <summary>
@@ -428,8 +428,8 @@ Namespace Controllers
                 If ClosePack() Then
                     _fuseChartsPack = New FuseChartsPack With {.GroupName = "New Group"}
                     _fuseChartsPack.AnnotationList = _annotationService.CreateNewAnnotationList(_fuseChartsPack)
-                    Dim newWorkspaceWindow = _sampleWindowFactory()
-                    If newWorkspaceWindow.GetSample(_fuseChartsPack) Then
+                    Dim sampleWindow = _sampleWindowFactory()
+                    If sampleWindow.GetSample(_fuseChartsPack) Then
                         _fuseChartsPack.Chart = _chartService.CreateNewChart(_fuseChartsPack)
                         RaiseEvent PackLoaded(_fuseChartsPack)
                         EditMode()
@@ -679,8 +679,8 @@ Namespace Controllers
 
         Public Sub About()
             Try
-                Dim w = _aboutWindowFactory()
-                w.ShowDialog()
+                Dim aboutWindow = _aboutWindowFactory()
+                aboutWindow.ShowDialog()
             Catch ex As Exception
                 HandleException(ex)
             End Try

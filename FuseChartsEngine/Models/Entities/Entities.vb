@@ -120,7 +120,7 @@ Namespace Models.Entities
                         ' with its label. For example, an ABN property whose text is 12 gives
                         ' "ABN: 12".
                         If (prop.PropertyName = "Notes") Then
-                            lines.AddLast(String.Format("{0}", prop.Description))
+                            lines.AddLast(prop.Description)
                         Else
                             lines.AddLast(String.Format("{0}: {1}", prop.PropertyName, prop.Description))
                         End If

@@ -66,16 +66,16 @@ Namespace Services.Config
                         ' Entries that are Nothing or lack an Id or Name are collected first and
                         ' removed in a second loop, because a collection cannot be changed while
                         ' For Each walks it; the removal is not written back to the file.
-                        Dim removeableConfigs = New List(Of DataSourceConfig)
+                        Dim removableConfigs = New List(Of DataSourceConfig)
 
-                        For Each config1 In config.DataSourcesConfigList.Configs
-                            If config1 Is Nothing OrElse String.IsNullOrWhiteSpace(config1.Id) OrElse String.IsNullOrWhiteSpace(config1.Name) Then
-                                removeableConfigs.Add(config1)
+                        For Each dataSourceConfig In config.DataSourcesConfigList.Configs
+                            If dataSourceConfig Is Nothing OrElse String.IsNullOrWhiteSpace(dataSourceConfig.Id) OrElse String.IsNullOrWhiteSpace(dataSourceConfig.Name) Then
+                                removableConfigs.Add(dataSourceConfig)
                             End If
                         Next
 
-                        For Each config1 In removeableConfigs
-                            config.DataSourcesConfigList.Configs.Remove(config1)
+                        For Each dataSourceConfig In removableConfigs
+                            config.DataSourcesConfigList.Configs.Remove(dataSourceConfig)
                         Next
                     End If
 

@@ -86,15 +86,15 @@ Namespace Services.DataSources
                     Using dr = cmd.ExecuteReader()
                         While dr.Read
                             Dim entityName = dr.GetString(1)
-                            Dim subjref = dr.GetString(2)
+                            Dim typeDescription = dr.GetString(2)
                             Dim mappedType = EntityType.Company
 
                             ' TypeMappings is scanned in enumeration order, and the first key with
-                            ' any pattern matching under VB Like wins; for example, subjref
+                            ' any pattern matching under VB Like wins; for example, typeDescription
                             ' "TRUST01" with the pattern "TRUST*" maps to that key, and no match
                             ' leaves Company.
                             For Each typeMap In Config.TypeMappings
-                                If typeMap.Value.Any(Function(mappingText) subjref Like mappingText) Then
+                                If typeMap.Value.Any(Function(mappingText) typeDescription Like mappingText) Then
                                     mappedType = typeMap.Key
                                     Exit For
                                 End If
@@ -185,12 +185,12 @@ Namespace Services.DataSources
 
                     If Not selectedGroup Is Nothing Then
                         pack.GroupName = selectedGroup.Name
-                        Dim entityLists = selectedDataSource.GetEntities(selectedGroup, pack)
+                        Dim entityList = selectedDataSource.GetEntities(selectedGroup, pack)
 
                         ' The multi-selector's result replaces any earlier list outright, even
                         ' when it is Nothing, and entity normalisation then runs on the pack as it
                         ' now stands.
-                        Dim selectedEntities = _entityMultiSelectorWindowFactory.Invoke().ShowDialog(entityLists, _entityService, pack)
+                        Dim selectedEntities = _entityMultiSelectorWindowFactory.Invoke().ShowDialog(entityList, _entityService, pack)
                         pack.EntityList = selectedEntities
                         _entityService.NormalisePack(pack)
                     End If

@@ -52,8 +52,7 @@ Namespace Services.Entities
         Public Function CreateNewEntityList(ByVal pack As Models.FuseChartsPack) As Models.Entities.EntityList Implements IEntityService.CreateNewEntityList
             ' The list starts empty and points back to pack. NormalisePack uses this when a loaded
             ' pack has no list.
-            Dim entityList = New EntityList With {.Pack = pack}
-            Return entityList
+            Return New EntityList With {.Pack = pack}
         End Function
 
         ''' <summary>

@@ -14,13 +14,13 @@ Namespace Services.Entities
         ''' Filled once by the constructor. Each array's order is the order in which fields are
         ''' yielded and added to ExtraProperties.
         ''' </summary>
-        Private _PropertyTypes As IDictionary(Of EntityType, IEnumerable(Of ExtraProperty.PropertyType))
+        Private _propertyTypes As IDictionary(Of EntityType, IEnumerable(Of ExtraProperty.PropertyType))
 
         Public Sub New()
             ' Only types listed with Ownership get an OwnershipProperty, and only those listed
             ' with Control get a ControlProperty. Individual gets neither, and TrusteeCompany gets
             ' Control only.
-            _PropertyTypes = New Dictionary(Of EntityType, IEnumerable(Of ExtraProperty.PropertyType)) From {
+            _propertyTypes = New Dictionary(Of EntityType, IEnumerable(Of ExtraProperty.PropertyType)) From {
                 {EntityType.Individual, {
                     ExtraProperty.PropertyType.Birthday,
                     ExtraProperty.PropertyType.Abn,
@@ -65,14 +65,13 @@ Namespace Services.Entities
         Public ReadOnly Property PropertyTypes As IDictionary(Of EntityType, IEnumerable(Of ExtraProperty.PropertyType))
             Get
                 ' Returns the live dictionary, so edits through it change every later lookup.
-                Return _PropertyTypes
+                Return _propertyTypes
             End Get
         End Property
 
         Public Function GetPropertyTypes(ByVal entityType As EntityType) As IEnumerable(Of ExtraProperty.PropertyType) Implements IPropertyService.GetPropertyTypes
             ' The dictionary indexer throws KeyNotFoundException for a type absent from the table.
-            Dim associatedProperties = PropertyTypes(entityType)
-            Return associatedProperties
+            Return PropertyTypes(entityType)
         End Function
 
         ''' <summary>

@@ -8,8 +8,6 @@ Imports FuseChartsEngine.Models.Entities
 Imports FuseChartsEngine.Models.Visualisation
 Imports System.Security.Cryptography
 Imports System.Runtime.Serialization.Formatters
-Imports FuseChartsEngine.Services.Structure
-Imports FuseChartsEngine.Services.Presentation
 Imports System.Windows
 Imports System.IO.Compression
 Imports Syncfusion.Pdf.Parsing
@@ -124,8 +122,8 @@ Public Class FuseChartsSerializer
                                 myWriter.Flush()
                                 ms.Position = 0
                             End Using
-                            Using myWriter As New StreamReader(ms)
-                                xml = _zipper.Decompress(myWriter.ReadToEnd())
+                            Using myReader As New StreamReader(ms)
+                                xml = _zipper.Decompress(myReader.ReadToEnd())
                                 ' Only the PDF route passes its XML through UpgradeXML.
                                 xml = UpgradeXML(xml)
                             End Using

@@ -161,8 +161,7 @@ Public Class WpfPrinter
             End Using
         End Using
 
-        Dim zipper As IZipper = New ZipperService()
-        chartXml = zipper.Compress(chartXml)
+        chartXml = _zipper.Compress(chartXml)
 
         metadata.SetQuery("/iTXt/Keyword", "FuseChartsXml".ToCharArray())
         metadata.SetQuery("/iTXt/TextEntry", chartXml)
@@ -197,13 +196,13 @@ Public Class WpfPrinter
 
         Me.ExportToPng(wpfControl, chart, filepath:=tempPath, launch:=False)
 
-        Dim b As BitmapSource
+        Dim image As BitmapSource
         Using stream = File.OpenRead(tempPath)
-            b = BitmapFrame.Create(stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
+            image = BitmapFrame.Create(stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
         End Using
         File.Delete(tempPath)
 
-        Clipboard.SetImage(b)
+        Clipboard.SetImage(image)
     End Sub
 End Class
 End Namespace

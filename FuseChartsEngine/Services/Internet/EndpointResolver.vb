@@ -53,8 +53,8 @@ Public Class EndpointResolver
 
 
                 Dim client = _restClientFactory.GetRestClient(ResolverUrl)
-                Dim Request = New RestRequest(ResolverUrl)
-                Dim response As IRestResponse = client.Get(Request)
+                Dim request = New RestRequest(ResolverUrl)
+                Dim response As IRestResponse = client.Get(request)
 
                 If response.IsSuccessful Then
 

@@ -48,10 +48,7 @@ End Class
 Public Class AssemblyHelper
     Implements IAssemblyHelper
     Public Function GetVersion() As Version Implements IAssemblyHelper.GetVersion
-        Dim assembly As Reflection.Assembly = Reflection.Assembly.GetEntryAssembly()
-        Dim assembyName As Reflection.AssemblyName = assembly.GetName()
-        Dim result As Version = assembyName.Version
-        Return result
+        Return Reflection.Assembly.GetEntryAssembly().GetName().Version
     End Function
 End Class
 Public Class Updater
@@ -69,16 +66,16 @@ Public Class Updater
     End Sub
 
     Private Function IsVersionNewer(version As String) As Boolean
-        Dim versionArr As String() = _assemblyHelper.GetVersion().ToString.Split(".")
-        Dim vic = 0
-        Dim versionArrC As String() = version.Split(".")
-        For Each v As String In versionArrC
-            If Integer.Parse(versionArr(vic)) < Integer.Parse(v) Then
+        Dim currentVersionParts As String() = _assemblyHelper.GetVersion().ToString.Split(".")
+        Dim partIndex = 0
+        Dim servedVersionParts As String() = version.Split(".")
+        For Each part As String In servedVersionParts
+            If Integer.Parse(currentVersionParts(partIndex)) < Integer.Parse(part) Then
                 Return True
-            ElseIf Integer.Parse(versionArr(vic)) > Integer.Parse(v) Then
+            ElseIf Integer.Parse(currentVersionParts(partIndex)) > Integer.Parse(part) Then
                 Return False
             End If
-            vic = vic + 1
+            partIndex = partIndex + 1
         Next
         Return False
     End Function
@@ -88,15 +85,15 @@ Public Class Updater
         Dim client = _restClientFactory.GetRestClient(endpoint.ToString())
         Dim request = New RestRequest()
         Dim response = client.Get(request)
-        Dim myModel As UpdaterModel = Nothing
+        Dim updaterModel As UpdaterModel = Nothing
         If response.IsSuccessful Then
-            myModel = JsonConvert.DeserializeObject(Of UpdaterModel)(response.Content)
-            If myModel?.version IsNot Nothing Then
-                If IsVersionNewer(myModel?.version) Then
-                    myModel.IsNew = True
+            updaterModel = JsonConvert.DeserializeObject(Of UpdaterModel)(response.Content)
+            If updaterModel?.version IsNot Nothing Then
+                If IsVersionNewer(updaterModel?.version) Then
+                    updaterModel.IsNew = True
                 End If
 
-                Return myModel
+                Return updaterModel
             Else
                 Throw New Exception($"Did not understand the response from the {_productInfoProvider.SimpleProductName} update server.")
             End If

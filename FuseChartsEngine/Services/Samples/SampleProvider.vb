@@ -22,18 +22,18 @@ Public Class SampleProvider
     End Sub
 
     Private Sub GetSimple(pack As FuseChartsPack)
-        Dim root = _entityService.CreateNewEntityList(pack)
-        pack.EntityList = root
+        Dim entityList = _entityService.CreateNewEntityList(pack)
+        pack.EntityList = entityList
 
         pack.GroupName = "Mum and Dad"
 
-        Dim TrusteeCompany = _entityService.AddEntity(EntityType.TrusteeCompany, root)
+        Dim TrusteeCompany = _entityService.AddEntity(EntityType.TrusteeCompany, entityList)
         TrusteeCompany.Name = "Trustee Company"
-        Dim Trust = _entityService.AddEntity(EntityType.Trust, root)
+        Dim Trust = _entityService.AddEntity(EntityType.Trust, entityList)
         Trust.Name = "Fam Trust"
-        Dim Dad = _entityService.AddEntity(EntityType.Individual, root)
+        Dim Dad = _entityService.AddEntity(EntityType.Individual, entityList)
         Dad.Name = "Dad"
-        Dim Mum = _entityService.AddEntity(EntityType.Individual, root)
+        Dim Mum = _entityService.AddEntity(EntityType.Individual, entityList)
         Mum.Name = "Mum"
 
         _relationshipService.AddControl(TrusteeCompany, Trust)

@@ -93,7 +93,7 @@ Namespace Services.Ticketing
 
             ' The header carries the current time and the assembly version, followed by the user's
             ' domain and name, then the caller's details.
-            Dim enquiryDetails As String = String.Format($"<B>New Support Ticket {Now.ToString("yyyy-MM-dd HH:mm")}</B> - ({_assemblyHelper.GetVersion().ToString()})")
+            Dim enquiryDetails As String = $"<B>New Support Ticket {Now.ToString("yyyy-MM-dd HH:mm")}</B> - ({_assemblyHelper.GetVersion().ToString()})"
             enquiryDetails += $"<Br /><Br />{Environment.UserDomainName} - {Environment.UserName} - FuseCharts - "
             enquiryDetails += vbCrLf + details
 

@@ -239,21 +239,21 @@ Namespace Services.Visualisation
 
             If newNode.PersistedFontProperties Is Nothing Then newNode.PersistedFontProperties = New FontProperties
 
-            Dim contr = entity.GetControlProperty
-            If Not contr Is Nothing Then
+            Dim controlProperty = entity.GetControlProperty
+            If Not controlProperty Is Nothing Then
                 Dim controllingEntities As New List(Of Control)
                 ' Intermediary controls are those whose controlling entity is a trustee company or
                 ' corporate agent; the query is lazy and is evaluated again each time it is
                 ' enumerated.
-                Dim intermCompanies = From x In contr.Controls
+                Dim intermediaryControls = From x In controlProperty.Controls
                                       Where x.ControllingEntity.EntityType = EntityType.TrusteeCompany _
                                         Or x.ControllingEntity.EntityType = EntityType.CorporateAgent
                 ' Keeps only those carried-over parent entries whose third item equals the
                 ' ControllingEntityId of one of these intermediary controls; all other entries are
                 ' dropped before CreateContainer adds fresh Control entries.
                 newNode.ParentIds = New LinkedList(Of Tuple(Of String, ChartEntityNode.ParentType, String)) _
-                                    (From x In newNode.ParentIds Where intermCompanies.FirstOrDefault(Function(y) y.ControllingEntityId = x.Item3) IsNot Nothing)
-                For Each item In intermCompanies
+                                    (From x In newNode.ParentIds Where intermediaryControls.FirstOrDefault(Function(y) y.ControllingEntityId = x.Item3) IsNot Nothing)
+                For Each item In intermediaryControls
                     controllingEntities.Add(item)
                 Next
                 ' A container is added for every entity that has a control property, even when no
