@@ -52,10 +52,10 @@ Module Launcher
     Private Sub Bootstrap()
         ' Stays Nothing if the file is missing or unreadable, so neither /noinstall nor
         ' /license is passed.
-        Dim LaunchOptions As LaunchOptions = Nothing
+        Dim options As LaunchOptions = Nothing
         Try
             Dim serialiser As New LaunchOptionsSerialiser
-            LaunchOptions = serialiser.GetLaunchOptions
+            options = serialiser.GetLaunchOptions
         Catch ex As Exception
             MessageBox.Show($"Could not read launch options: {ex.Message}")
         End Try
@@ -71,11 +71,11 @@ Module Launcher
         ' The flag and the quoted value are separate arguments, so Launch sees "/parent"
         ' followed by the unquoted path.
         args.AddLast($"/parent ""{oldPath}""")
-        If Not LaunchOptions Is Nothing Then
+        If Not options Is Nothing Then
             ' Any readable options file suppresses installation, even one without a key.
             args.AddLast("/noinstall")
-            If Not String.IsNullOrWhiteSpace(LaunchOptions.LicenseKey) Then
-                args.AddLast($"/license ""{LaunchOptions.LicenseKey}""")
+            If Not String.IsNullOrWhiteSpace(options.LicenseKey) Then
+                args.AddLast($"/license ""{options.LicenseKey}""")
             End If
         End If
 

@@ -6,9 +6,9 @@ Public Interface IZipper
     ''' Both directions take and return String, so compressed output is carried as text rather than
     ''' bytes.
     ''' </summary>
-    Function Compress(aString As String) As String
+    Function Compress(text As String) As String
 
-    Function Decompress(aString As String) As String
+    Function Decompress(text As String) As String
 
 End Interface
 

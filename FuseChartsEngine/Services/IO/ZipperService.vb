@@ -10,34 +10,34 @@ Namespace Services.IO
 Public Class ZipperService
     Implements IZipper
 
-    Public Function Compress(aString As String) As String Implements IZipper.Compress
+    Public Function Compress(text As String) As String Implements IZipper.Compress
         Dim retVal As String = ""
-        Dim b() As Byte = Unicode.GetBytes(aString)
+        Dim bytes() As Byte = Unicode.GetBytes(text)
 
         Using mso = New MemoryStream()
             ' The GZip stream must be closed before ToArray so its final block is flushed into
             ' mso. ToArray still works after the MemoryStream is closed.
             Using gs = New GZipStream(mso, CompressionMode.Compress)
-                gs.Write(b, 0, b.Length)
+                gs.Write(bytes, 0, bytes.Length)
             End Using
             retVal = System.Convert.ToBase64String(mso.ToArray)
         End Using
         Return retVal
     End Function
 
-    Public Function Decompress(aString As String) As String Implements IZipper.Decompress
+    Public Function Decompress(text As String) As String Implements IZipper.Decompress
         ' Expects Base64 text of GZip data made by Compress. Other input throws FormatException or
         ' InvalidDataException.
-        Dim c() As Byte = System.Convert.FromBase64String(aString)
+        Dim compressed() As Byte = System.Convert.FromBase64String(text)
         Dim retVal As String = ""
-        Using msi = New MemoryStream(c)
+        Using msi = New MemoryStream(compressed)
             Using mso = New MemoryStream()
                 Using gs = New GZipStream(msi, CompressionMode.Decompress)
                     gs.CopyTo(mso)
                 End Using
-                Dim b() As Byte = mso.ToArray()
+                Dim bytes() As Byte = mso.ToArray()
                 ' Decoded as UTF-16 to match the encoding Compress uses.
-                retVal = Unicode.GetString(b)
+                retVal = Unicode.GetString(bytes)
             End Using
         End Using
         Return retVal
