@@ -183,13 +183,13 @@ Public Class CSVDataSource
                 Case "Acn"
                     entity.ExtraProperties.Add(New TextProperty(entity, ExtraProperty.PropertyType.Acn, value))
                 Case "Birthday"
-                    Dim tmpDate As DateTime
+                    Dim birthday As DateTime
                     ' en-AU reads dates day first, so "03/04/1980" becomes 3 April 1980. A
                     ' birthday that fails to parse is dropped without error and the row is
                     ' still kept.
                     Dim cultureInfo = System.Globalization.CultureInfo.GetCultureInfo("en-AU")
-                    If (DateTime.TryParse(value, cultureInfo, Globalization.DateTimeStyles.None, tmpDate)) Then
-                        entity.ExtraProperties.Add(New DateProperty(entity, ExtraProperty.PropertyType.Birthday, tmpDate))
+                    If (DateTime.TryParse(value, cultureInfo, Globalization.DateTimeStyles.None, birthday)) Then
+                        entity.ExtraProperties.Add(New DateProperty(entity, ExtraProperty.PropertyType.Birthday, birthday))
                     End If
             End Select
 

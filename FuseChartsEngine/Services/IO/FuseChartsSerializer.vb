@@ -106,8 +106,8 @@ Public Class FuseChartsSerializer
                 ' Only this branch sets filepath, so packs read from PDF or PNG come back with no
                 ' SaveLocation.
                 filepath = path
-                Using fs As StreamReader = New StreamReader(path)
-                    xml = fs.ReadToEnd()
+                Using reader As StreamReader = New StreamReader(path)
+                    xml = reader.ReadToEnd()
                 End Using
             ElseIf extension = ".pdf" Then
                 Using doc = New PdfLoadedDocument(path)
